@@ -66,6 +66,10 @@ Public Class MainWindow
 
     End Sub
 
+    Private Sub mnuExit_Click(sender As Object, e As RoutedEventArgs) Handles mnuExit.Click
+        Me.Close()
+    End Sub
+
     Private Sub mnuAbout_Click(sender As Object, e As RoutedEventArgs) Handles mnuAbout.Click
         Dim objWin As New winAbout()
         objWin.ShowDialog()
