@@ -47,10 +47,12 @@ Public Class winError
     Private Sub btnEmail_Click(sender As Object, e As RoutedEventArgs) Handles btnEmail.Click
         Try
             Dim strPerson As String = "support@errors.example"
-            Dim strSubject As String = String.Format("Error in {0}", txtProgram.Text)
-            ' %0D%0A is the URL-encoded CR LF that a mailto body needs for line breaks.
+            Dim strSubject As String = Uri.EscapeDataString(String.Format("Error in {0}", txtProgram.Text))
+            ' %0D%0A is the URL-encoded CR LF that a mailto body needs for line breaks. The filtered
+            ' error text holds bare LFs, which become CR LF before the values are URL-encoded.
             Dim strBody As String = String.Format("{0} ver. {1}%0D%0ATime: {2}%0D%0AOS: {3}%0D%0A%0D%0A{4}",
-                                                  txtProgram.Text, txtVersion.Text, txtTime.Text, txtOS.Text, txtError.Text.Replace(vbCrLf, "%0D%0A"))
+                                                  Uri.EscapeDataString(txtProgram.Text), Uri.EscapeDataString(txtVersion.Text), Uri.EscapeDataString(txtTime.Text),
+                                                  Uri.EscapeDataString(txtOS.Text), Uri.EscapeDataString(txtError.Text.Replace(vbLf, vbCrLf)))
 
             Dim p As String = String.Format("mailto:{0}?subject={1}&body={2}", strPerson, strSubject, strBody)
             Process.Start(p)
