@@ -58,7 +58,6 @@ Public Class clsUpdate
             dict = New Dictionary(Of String, String)
             Dim client As New WebClient
             Dim stream As Stream
-            Dim reader As StreamReader
             Dim arr As String()
 
             Try
@@ -69,18 +68,20 @@ Public Class clsUpdate
                 Return False
             End Try
 
-            reader = New StreamReader(stream)
-            While reader.Peek >= 0
-                ' Split() with no arguments splits on whitespace. Only lines with exactly two
-                ' fields, name and version, are kept. A duplicate name makes Add throw, which ends
-                ' reading but keeps the earlier entries.
-                arr = reader.ReadLine.Split()
-                If arr.Count = 2 Then
-                    dict.Add(arr(0), arr(1))
-                    result = True
-                End If
+            ' Closing the reader closes the stream and its connection, even when Add throws.
+            Using reader As New StreamReader(stream)
+                While reader.Peek >= 0
+                    ' Split() with no arguments splits on whitespace. Only lines with exactly two
+                    ' fields, name and version, are kept. A duplicate name makes Add throw, which ends
+                    ' reading but keeps the earlier entries.
+                    arr = reader.ReadLine.Split()
+                    If arr.Count = 2 Then
+                        dict.Add(arr(0), arr(1))
+                        result = True
+                    End If
 
-            End While
+                End While
+            End Using
 
         Catch ex As Exception
             clsError.ShowError(ex)
