@@ -10,9 +10,11 @@ Public Class winSettings
             ' Parse only validates the address, and the text as typed is what gets stored. An
             ' invalid address throws before any setting changes.
             Dim ip As IPAddress = IPAddress.Parse(txtIpAddress.Text)
-            ' Non-numeric text makes CInt throw InvalidCastException before either setting is
-            ' stored.
-            clsSettings.PortNum = CInt(txtPortNum.Text)
+            ' Text that is not a whole number from 0 to 65535 throws InvalidCastException before
+            ' either setting is stored.
+            Dim port As Integer
+            If Not Integer.TryParse(txtPortNum.Text, port) OrElse port < IPEndPoint.MinPort OrElse port > IPEndPoint.MaxPort Then Throw New InvalidCastException
+            clsSettings.PortNum = port
             clsSettings.IPAddress = txtIpAddress.Text
             ' Setting DialogResult closes the dialog. After a validation message it stays open.
             Me.DialogResult = True
