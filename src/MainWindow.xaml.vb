@@ -31,7 +31,7 @@ Public Class MainWindow
                 m_objData = New ProfilerData.ProData
                 ' Handlers are attached to a new ProData object for every load.
                 AddHandler m_objData.ProgressChanged, AddressOf objData_ProgressChanged
-                AddHandler m_objData.RunWorkerCompleted, AddressOf objData_RunWorkedCompleted
+                AddHandler m_objData.RunWorkerCompleted, AddressOf objData_RunWorkerCompleted
                 mnuShowProcessing.Header = "Loading the XML file"
                 pbarLoad.Value = 0
                 m_objData.Load(objFileDialog.FileName, "")
@@ -48,7 +48,7 @@ Public Class MainWindow
         pbarLoad.Value = e.ProgressPercentage
     End Sub
 
-    Private Sub objData_RunWorkedCompleted(sender As Object, e As System.ComponentModel.RunWorkerCompletedEventArgs)
+    Private Sub objData_RunWorkerCompleted(sender As Object, e As System.ComponentModel.RunWorkerCompletedEventArgs)
         ' Done
         m_Dict = m_objData.ProfilerDictionary
         m_List = m_objData.TitleList
